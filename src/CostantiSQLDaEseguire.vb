@@ -83,10 +83,11 @@ Module CostantiSQLDaEseguire
         ' from the other Anno character and the old Stagione. SQL Server evaluates every
         ' right-hand side on the pre-update row, so Stagione inside the Anno expression is still
         ' the old value. Example: Anno 'P1' with Stagione '4' gives Stagione 'P' and Anno '14'.
-        ' Anno '4P' with Stagione '1' also gives Stagione 'P' and Anno '14'. Once Stagione holds a
-        ' season letter the WHERE clause no longer selects the row, so a second run leaves it
-        ' unchanged. Rows with Stagione NULL are never selected.
-        listaScriptSql.Add(New QueryDaEseguire("UPDATE Movimento set stagione=case when (substring(anno,1,1) = 'P' or substring(anno,1,1) = 'E' or substring(anno,1,1) = 'A'  or substring(anno,1,1) = 'I') then substring(anno,1,1) else substring(anno,2,1) end , anno = case when (substring(anno,1,1) = 'P' or substring(anno,1,1) = 'E' or substring(anno,1,1) = 'A'  or substring(anno,1,1) = 'I') then substring(anno,2,1)+stagione else stagione+substring(anno,1,1)end where TipoDocumento= 'Scontrino' and stagione <>'E' and stagione <>'P' and  stagione <>'A' and  stagione <>'I'", "Aggiornamento anno-stagione in movimenti per scontrini modificati da storico.."))
+        ' Anno '4P' with Stagione '1' also gives Stagione 'P' and Anno '14'. The WHERE clause selects
+        ' a row only while one of the first two Anno characters is such a letter and Stagione is
+        ' not, so a second run, or a row with another Stagione such as 'C', leaves it unchanged.
+        ' Rows with Stagione NULL are never selected.
+        listaScriptSql.Add(New QueryDaEseguire("UPDATE Movimento set stagione=case when (substring(anno,1,1) = 'P' or substring(anno,1,1) = 'E' or substring(anno,1,1) = 'A'  or substring(anno,1,1) = 'I') then substring(anno,1,1) else substring(anno,2,1) end , anno = case when (substring(anno,1,1) = 'P' or substring(anno,1,1) = 'E' or substring(anno,1,1) = 'A'  or substring(anno,1,1) = 'I') then substring(anno,2,1)+stagione else stagione+substring(anno,1,1)end where TipoDocumento= 'Scontrino' and stagione <>'E' and stagione <>'P' and  stagione <>'A' and  stagione <>'I' and (substring(anno,1,1) in ('P','E','A','I') or substring(anno,2,1) in ('P','E','A','I'))", "Aggiornamento anno-stagione in movimenti per scontrini modificati da storico.."))
 
         ' The column test lets this entry run again once the columns exist.
         listaScriptSql.Add(New QueryDaEseguire("IF NOT EXISTS( SELECT * FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = 'Negozio' AND  COLUMN_NAME = 'SostituitoDa') BEGIN ALTER TABLE dbo.Negozio ADD SostituitoDa nvarchar(10) NULL,SostituitoIl datetime NULL End", "Colonne tabella negozi Sostituito..."))
@@ -192,7 +193,7 @@ Module CostantiSQLDaEseguire
         ' and the upper inclusive, so consecutive calls where one @aData becomes the next @daData
         ' neither lose nor repeat a change. A NULL SyncStartUPBen makes the date test unknown, and
         ' that shop gets no rows. Deleted rows come back from cancellazioni with Quantita 0 and
-        ' TipoMovimento always 'Scarico'. That branch has no TipoDocumento filter, so deleted
+        ' their logged TipoMovimento. That branch has no TipoDocumento filter, so deleted
         ' receipts come through too and callers must filter. Both branches must keep the same
         ' column count and order, because the callers read columns by name from this result.
         listaScriptSql.Add(New QueryDaEseguire("CREATE FUNCTION [dbo].[getMovSyncBen] (@negozio as nvarchar(10), @daData as datetime, @adata as datetime) " &
@@ -206,7 +207,7 @@ Module CostantiSQLDaEseguire
                                                    "  UNION ALL " & vbCrLf &
                                                    " -- azzeramento  delle giornate non più presenti" & vbCrLf &
                                                    " SELECT cancellazioni.IDNegozio,cancellazioni.IDArticolo, 0 AS Quantita, " &
-                                                       " cancellazioni.DataDocumento AS Data, 'Scarico' AS TipoMovimento, " &
+                                                       " cancellazioni.DataDocumento AS Data, cancellazioni.TipoMovimento, " &
                                                        " cancellazioni.CodiceDocumento,cancellazioni.TipoDocumento, " &
                                                        " cancellazioni.Prezzo, cancellazioni.Costo, cancellazioni.Stagione, cancellazioni.Anno, cancellazioni.RigaDocumento, cancellazioni.fornitore, " &
                                                        "cancellazioni.dataspedizione, cancellazioni.DataInsTabella " &
