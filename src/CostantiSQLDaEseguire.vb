@@ -94,13 +94,13 @@ Module CostantiSQLDaEseguire
         listaScriptSql.Add(New QueryDaEseguire("IF NOT EXISTS( SELECT * FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = 'Negozio' AND  COLUMN_NAME = 'SyncStartUPBen') BEGIN ALTER TABLE dbo.Negozio ADD SyncStartUPBen datetime NULL End", "Colonna tabella negozi SyncStartUPBen..."))
 
         listaScriptSql.Add(New QueryDaEseguire("IF NOT EXISTS( SELECT * FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = 'Articolo' AND  COLUMN_NAME = 'TipoCodice') BEGIN ALTER TABLE dbo.Articolo ADD TipoCodice nvarchar(5) NULL,Fornitore nvarchar(5) NULL End", "Inserimento colonne TipoCodice e Fornitore in tabella Articolo"))
-        ' Entries 76 to 78 must stay in this order. Packing lists set 'A' and the supplier first.
+        ' These three entries must stay in this order. Packing lists set 'A' and the supplier first.
         ' Orders then overwrite the supplier where both exist. 'B' only fills rows still NULL.
         ' When one article joins several packing lists or orders, the supplier comes from one of
         ' them with no set order.
         listaScriptSql.Add(New QueryDaEseguire("UPDATE  Articolo SET   TipoCodice = N'A', Fornitore = PLT.Fornitore FROM Articolo INNER JOIN PLD ON Articolo.IDArticolo = PLD.IDArticolo INNER JOIN PLT ON PLD.IDPLT = PLT.IDPLT", "Aggiornamento TipoCodice 'A' e Fornitore in tabella Articolo da PL"))
         listaScriptSql.Add(New QueryDaEseguire("UPDATE Articolo SET TipoCodice = N'A', Fornitore = OrdineT.Fornitore FROM  Articolo INNER JOIN OrdineD ON Articolo.IDArticolo = OrdineD.IDArticolo INNER JOIN OrdineT ON OrdineD.IDOrdineT = OrdineT.IDOrdineT", "Aggiornamento TipoCodice 'A' e Fornitore in tabella Articolo da Ordini"))
-        ' Depends on 76 and 77 having set 'A'. Rows with no 'A' row of the same Articolo keep
+        ' Depends on the two above having set 'A'. Rows with no 'A' row of the same Articolo keep
         ' TipoCodice NULL, which the export functions read as 'A' through coalesce.
         listaScriptSql.Add(New QueryDaEseguire("UPDATE Articolo SET TipoCodice = N'B', Fornitore = Articolo_1.Fornitore FROM Articolo INNER JOIN Articolo AS Articolo_1 ON Articolo.Articolo = Articolo_1.Articolo WHERE (Articolo.TipoCodice IS NULL) AND (Articolo_1.TipoCodice = N'A')", "Aggiornamento TipoCodice 'B' e Fornitore in tabella Articolo da altro articolo"))
 
@@ -476,7 +476,7 @@ Module CostantiSQLDaEseguire
         listaScriptSql.Add(New QueryDaEseguire("IF NOT EXISTS (SELECT * FROM tblIva " &
                                                "WHERE cod_iva='22') " &
                                                "INSERT INTO [tblIva]([cod_iva],[des_iva],[prc_iva],[prc_indetraibile],[flg_iva_esente],[flg_plafond],[UserIns],[DataIns]) VALUES('22','IVA 22',22,0,0,0,'PRIRIMEX',getdate())", "Creazione Aliquota Iva 22"))
-        ' Comes after 383, so code '22' exists before articles switch to it.
+        ' Comes after the entry above, so code '22' exists before articles switch to it.
         listaScriptSql.Add(New QueryDaEseguire("UPDATE Articolo SET Iva = '22' " &
                                                " WHERE Iva = '21'", "Aggiornamento Aliquota Iva da 21 a 22 in tabella Articoli"))
 
