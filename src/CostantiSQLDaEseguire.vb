@@ -436,9 +436,9 @@ Module CostantiSQLDaEseguire
         ' Only drops NegozioInsMod; no entry in either list creates it again.
         listaScriptSql.Add(New QueryDaEseguire("IF  EXISTS (SELECT * FROM sys.triggers WHERE object_id = OBJECT_ID(N'[dbo].[NegozioInsMod]')) DROP TRIGGER [dbo].[NegozioInsMod]", "Eliminazione dell'eventuale trigger di eliminazione cancellazione"))
 
-        listaScriptSql.Add(New QueryDaEseguire(("IF EXISTS (SELECT * FROM sys.objects WHERE object_id = OBJECT_ID(N'[dbo].[creaTblColori]') AND type = N'P') " &
+        listaScriptSql.Add(New QueryDaEseguire("IF EXISTS (SELECT * FROM sys.objects WHERE object_id = OBJECT_ID(N'[dbo].[creaTblColori]') AND type = N'P') " &
                                                 "BEGIN DROP PROCEDURE [dbo].[creaTblColori]  " &
-                                                 "END"), "Eliminazione creaTblColori"))
+                                                 "END", "Eliminazione creaTblColori"))
 
         ' Copies Desvar rows with Chiave 'COLORE' into tblColore of the database named in
         ' @dbDestinazione, tagged with @cliente, taking RGB from Lingue. That name is pasted into
@@ -489,9 +489,9 @@ Module CostantiSQLDaEseguire
     Public Function GetScriptSqlWeb() As List(Of QueryDaEseguire)
         Dim listaScriptSql As New List(Of QueryDaEseguire)
 
-        listaScriptSql.Add(New QueryDaEseguire(("IF EXISTS (SELECT * FROM sys.objects WHERE object_id = OBJECT_ID(N'[dbo].[aggiornaArticoli_daDB]') AND type = N'P') " &
+        listaScriptSql.Add(New QueryDaEseguire("IF EXISTS (SELECT * FROM sys.objects WHERE object_id = OBJECT_ID(N'[dbo].[aggiornaArticoli_daDB]') AND type = N'P') " &
                                                  "BEGIN DROP PROCEDURE [dbo].[aggiornaArticoli_daDB]  " &
-                                                 "END"), "Eliminazione creaTblColori"))
+                                                 "END", "Eliminazione creaTblColori"))
 
         ' Imports articles, brands (Desvar 'MAR'), colours ('COLORE') and sizes ('TAGLIA') from
         ' @dbOrigine into this database for @cliente, all in one transaction. @dbOrigine and
